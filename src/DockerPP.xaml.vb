@@ -1787,6 +1787,7 @@ Partial Public Class DockerPP : Inherits System.Windows.Controls.UserControl
                                 CorelPP.ActiveDocument.CropToMask()
                                 CorelPP.ActiveDocument.Mask.Delete()
                                 CorelPP.ActiveDocument.Layers.Merge()
+                                Exit For
 
                             End If
 
@@ -1822,6 +1823,7 @@ Partial Public Class DockerPP : Inherits System.Windows.Controls.UserControl
                                     CorelPP.ActiveDocument.CropToMask()
                                     CorelPP.ActiveDocument.Mask.Delete()
                                     CorelPP.ActiveDocument.Layers.Merge()
+                                    Exit For
 
                                 End If
 
