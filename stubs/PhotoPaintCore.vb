@@ -136,10 +136,7 @@ Public Class Document
     ' The new canvas's lower-left corner is at (x, y) on the old one. Layers and the mask keep
     ' their place on the image, and the background covers the new canvas.
     Private Sub Reframe(ByVal x As Integer, ByVal y As Integer, ByVal width As Integer, ByVal height As Integer)
-        For Each layer As Layer In Layers.Items
-            layer.Area.X -= x
-            layer.Area.Y -= y
-        Next
+        Call New LayerRange(Me, Layers.Items).Shift(-x, -y)
         Mask.Area.X -= x
         Mask.Area.Y -= y
         _SizeWidth = width
@@ -360,10 +357,7 @@ Public Class LayerRange
             Return members.Min(Function(layer) layer.Area.X)
         End Get
         Set(ByVal value As Integer)
-            Dim shift As Integer = value - PositionX
-            For Each layer As Layer In members
-                layer.Area.X += shift
-            Next
+            Shift(value - PositionX, 0)
         End Set
     End Property
 
@@ -372,10 +366,7 @@ Public Class LayerRange
             Return members.Min(Function(layer) layer.Area.Y)
         End Get
         Set(ByVal value As Integer)
-            Dim shift As Integer = value - PositionY
-            For Each layer As Layer In members
-                layer.Area.Y += shift
-            Next
+            Shift(0, value - PositionY)
         End Set
     End Property
 
@@ -386,6 +377,13 @@ Public Class LayerRange
         For Each layer As Layer In members
             layer.Area.Width = CInt(layer.Area.Width * scaleX)
             layer.Area.Height = CInt(layer.Area.Height * scaleY)
+        Next
+    End Sub
+
+    Friend Sub Shift(ByVal x As Integer, ByVal y As Integer)
+        For Each layer As Layer In members
+            layer.Area.X += x
+            layer.Area.Y += y
         Next
     End Sub
 
