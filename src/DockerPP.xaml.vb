@@ -628,8 +628,10 @@ Partial Public Class DockerPP : Inherits System.Windows.Controls.UserControl
                         ajustSizeInProgress = False
 
                         ajustCropButton.IsEnabled = True
+                        ' Writing the width box remakes the mask from the boxes, so the height is read first.
+                        Dim maskHeight = CorelPP.ActiveDocument.Mask.SizeHeight
                         newImageSizeX.Text = fromPixels(currentUnit, CorelPP.ActiveDocument.Mask.SizeWidth, documentResolutionX)
-                        newImageSizeY.Text = fromPixels(currentUnit, CorelPP.ActiveDocument.Mask.SizeHeight, documentResolutionY)
+                        newImageSizeY.Text = fromPixels(currentUnit, maskHeight, documentResolutionY)
                         If Not currentSetTool = 34501 Then
                             SetActiveTool(34501)
                             currentSetTool = 34501
