@@ -1968,7 +1968,7 @@ Partial Public Class DockerPP : Inherits System.Windows.Controls.UserControl
 
     Private Sub bleedValue_TextChanged(ByVal sender As System.Object, ByVal e As System.Windows.Controls.TextChangedEventArgs) Handles bleedValue.TextChanged
         ' MaxLength limits only typing, so text set by code is cut to 6 characters separately.
-        bleedValue.MaxLength = 5
+        bleedValue.MaxLength = 6
         If bleedValue.Text.Length > 6 Then
             bleedValue.Text = bleedValue.Text.Substring(0, 6)
         End If
