@@ -29,8 +29,8 @@ Partial Public Class DockerPP : Inherits System.Windows.Controls.UserControl
 
     Public ajustSizeInProgress As Boolean
 
-    Public StertchOn As Boolean
-    Public StertchTypeOn As String
+    Public StretchOn As Boolean
+    Public StretchTypeOn As String
     Public CurrentUILang As String
 
     ''' <summary>
@@ -176,8 +176,8 @@ Partial Public Class DockerPP : Inherits System.Windows.Controls.UserControl
         ' The convention throughout: the button of the active choice is disabled and the others
         ' are enabled. This applies to both the stretch type buttons and the three tab buttons.
         StretchTypeMirror.IsEnabled = False
-        StertchTypeOn = "MirrorOption"
-        StertchOn = False
+        StretchTypeOn = "MirrorOption"
+        StretchOn = False
 
         ' The tab is set to "Stretch" just before this test, so at construction only the Stretch
         ' branch can run.
@@ -208,7 +208,7 @@ Partial Public Class DockerPP : Inherits System.Windows.Controls.UserControl
                 BleedButton.IsEnabled = False
                 ReSizeButton.IsEnabled = True
                 CropButton.IsEnabled = True
-                If StertchTypeOn = "MirrorOption" Then
+                If StretchTypeOn = "MirrorOption" Then
                     StretchTypeMirror.IsEnabled = False
                     StretchTypeBleed.IsEnabled = True
                 Else
@@ -387,29 +387,29 @@ Partial Public Class DockerPP : Inherits System.Windows.Controls.UserControl
         imageResolution.Text = CorelPP.ActiveDocument.DpiX
 
 
-        StertchOn = False
+        StretchOn = False
         imageStretchValue.Text = 0
         If CorelPP.ActiveDocument.Layers.Count > 0 Then
             Dim layerCount As Integer
 
             For layerCount = 1 To CorelPP.ActiveDocument.Layers.Count
-                Dim ActiveLayerNoError As Boolean = False
+                Dim ActiveLayerError As Boolean = False
                 Dim newname As String
                 ' Reading the active layer's name only probes that a layer is active. If the read
                 ' throws, this layer is not checked for the stretch tag.
                 Try
                     newname = CorelPP.ActiveLayer.Name.ToString()
                 Catch ex As Exception
-                    ActiveLayerNoError = True
+                    ActiveLayerError = True
                 End Try
-                If ActiveLayerNoError = False Then
+                If ActiveLayerError = False Then
                     If CorelPP.ActiveDocument.Layers(layerCount).URLAddress = "ThisIsTheStretch" Then
                         ' URLComment holds the depth in pixels written by applyBleed. It is shown
                         ' in the ruler unit using DpiX, e.g. 150 px at 300 dpi in mm gives
                         ' 150/300*25.4 = 12.7.
                         imageStretchValue.Text = fromPixels(CorelPP.ActiveDocument.Rulers.HUnits, CorelPP.ActiveDocument.Layers(layerCount).URLComment, CorelPP.ActiveDocument.DpiX)
                         bleedValue.Text = fromPixels(CorelPP.ActiveDocument.Rulers.HUnits, CorelPP.ActiveDocument.Layers(layerCount).URLComment, CorelPP.ActiveDocument.DpiX)
-                        StertchOn = True
+                        StretchOn = True
                         ' The shown size excludes both edges. Example: a 10 in wide document with
                         ' a 1 in stretch shows 8. VB converts the text to a number for this
                         ' subtraction.
@@ -517,7 +517,7 @@ Partial Public Class DockerPP : Inherits System.Windows.Controls.UserControl
 
                     ' With a stretch present, its depth is offered again and can be applied
                     ' directly. Without one, the box shows 0 and apply stays off.
-                    If StertchOn Then
+                    If StretchOn Then
                         bleedValue.Text = imageStretchValue.Text
                         applyBleedButton.IsEnabled = True
 
@@ -530,7 +530,7 @@ Partial Public Class DockerPP : Inherits System.Windows.Controls.UserControl
 
                 Else
                     currentActiveDocument = CorelPP.ActiveDocument.FileName
-                    If StertchOn Then
+                    If StretchOn Then
                         bleedValue.Text = imageStretchValue.Text
                         applyBleedButton.IsEnabled = True
 
@@ -609,7 +609,7 @@ Partial Public Class DockerPP : Inherits System.Windows.Controls.UserControl
                             BleedButton.IsEnabled = False
                             ReSizeButton.IsEnabled = True
                             CropButton.IsEnabled = True
-                            If StertchTypeOn = "MirrorOption" Then
+                            If StretchTypeOn = "MirrorOption" Then
                                 StretchTypeMirror.IsEnabled = False
                                 StretchTypeBleed.IsEnabled = True
                             Else
@@ -862,7 +862,7 @@ Partial Public Class DockerPP : Inherits System.Windows.Controls.UserControl
 
     ' Stretch functions
     Function bleedOn() As String
-        ' Both type buttons are enabled here. Callers then disable the one matching StertchTypeOn.
+        ' Both type buttons are enabled here. Callers then disable the one matching StretchTypeOn.
         bleedUnitType.Visibility = System.Windows.Visibility.Visible
         bleedValue.IsEnabled = True
         clearlBleedButton.IsEnabled = True
@@ -1409,7 +1409,7 @@ Partial Public Class DockerPP : Inherits System.Windows.Controls.UserControl
     ''' Accepts heights above 0 and up to the shown image height, which excludes any stretch edges.
     ''' Invalid input disables both crop buttons.
     ''' </summary>
-    Function validateNewImgeSizeY()
+    Function validateNewImageSizeY()
         ' this  is to validate the size of the mask
         If IsNumeric(newImageSizeY.Text) Then
             If newImageSizeY.Text <= 0 Then
@@ -1445,7 +1445,7 @@ Partial Public Class DockerPP : Inherits System.Windows.Controls.UserControl
     ''' <summary>
     ''' Same rule as the height check, against the shown image width.
     ''' </summary>
-    Function validateNewImgeSizeX()
+    Function validateNewImageSizeX()
         ' this  is to validate the size of the mask
         If IsNumeric(newImageSizeX.Text) Then
             If newImageSizeX.Text <= 0 Then
@@ -1488,14 +1488,14 @@ Partial Public Class DockerPP : Inherits System.Windows.Controls.UserControl
 
         ' VB "And" evaluates both calls, so both boxes are re-coloured even when the first check
         ' fails. The preview runs only when both sizes are valid.
-        If validateNewImgeSizeY() And validateNewImgeSizeX() Then
+        If validateNewImageSizeY() And validateNewImageSizeX() Then
             cropPreview()
         End If
     End Sub
 
     Private Sub newImageSizeY_TextChanged(ByVal sender As System.Object, ByVal e As System.Windows.Controls.TextChangedEventArgs) Handles newImageSizeY.TextChanged
         newImageSizeY.MaxLength = 6
-        If validateNewImgeSizeY() And validateNewImgeSizeX() Then
+        If validateNewImageSizeY() And validateNewImageSizeX() Then
             cropPreview()
         End If
 
@@ -1554,7 +1554,7 @@ Partial Public Class DockerPP : Inherits System.Windows.Controls.UserControl
         Else
             ' A stretched image is restored first, so the crop mask is measured on the image
             ' without its edges.
-            If StertchOn Then
+            If StretchOn Then
                 ClearStretch()
             End If
 
@@ -1679,13 +1679,13 @@ Partial Public Class DockerPP : Inherits System.Windows.Controls.UserControl
                 CorelPP.ActiveDocument.Mask.Delete()
             End If
             ' The current stretch depth is offered, or 0 when the image has none.
-            If StertchOn Then
+            If StretchOn Then
                 bleedValue.Text = imageStretchValue.Text
             Else
                 bleedValue.Text = 0
             End If
 
-            If StertchTypeOn = "MirrorOption" Then
+            If StretchTypeOn = "MirrorOption" Then
                 StretchTypeMirror.IsEnabled = False
                 StretchTypeBleed.IsEnabled = True
             Else
@@ -1721,7 +1721,7 @@ Partial Public Class DockerPP : Inherits System.Windows.Controls.UserControl
         Dim layerCount As Integer
         ' This flag is declared once for the whole method. After one failed probe, every later
         ' layer in this loop and in the removal loops below is skipped.
-        Dim ActiveLayerNoError As Boolean = False
+        Dim ActiveLayerError As Boolean = False
         Dim stretchLayerFound As Boolean = False
         Dim originalLayerFound As Boolean = False
 
@@ -1738,10 +1738,10 @@ Partial Public Class DockerPP : Inherits System.Windows.Controls.UserControl
                 Try
                     newname = CorelPP.ActiveLayer.Name.ToString()
                 Catch ex As Exception
-                    ActiveLayerNoError = True
+                    ActiveLayerError = True
 
                 End Try
-                If ActiveLayerNoError = False Then
+                If ActiveLayerError = False Then
                     If CorelPP.ActiveDocument.Layers(layerCount).URLAddress = "ThisIsTheStretch" Then
                         stretchLayerFound = True
                         layerDoc = layerDoc - 1
@@ -1766,11 +1766,11 @@ Partial Public Class DockerPP : Inherits System.Windows.Controls.UserControl
                         Try
                             newname2 = CorelPP.ActiveLayer.Name.ToString()
                         Catch ex2 As Exception
-                            ActiveLayerNoError = True
+                            ActiveLayerError = True
 
                         End Try
 
-                        If ActiveLayerNoError = False Then
+                        If ActiveLayerError = False Then
                             If CorelPP.ActiveDocument.Layers(layerCount).URLAddress = "ThisIsTheStretch" Then
                                 CorelPP.ActiveDocument.Layers(layerCount).Activate()
 
@@ -1806,11 +1806,11 @@ Partial Public Class DockerPP : Inherits System.Windows.Controls.UserControl
                             Try
                                 newname2 = CorelPP.ActiveLayer.Name.ToString()
                             Catch ex2 As Exception
-                                ActiveLayerNoError = True
+                                ActiveLayerError = True
 
                             End Try
 
-                            If ActiveLayerNoError = False Then
+                            If ActiveLayerError = False Then
                                 If CorelPP.ActiveDocument.Layers(layerCount).URLAddress = "ThisIsTheStretch" Then
                                     CorelPP.ActiveDocument.Layers(layerCount).Activate()
 
@@ -1862,7 +1862,7 @@ Partial Public Class DockerPP : Inherits System.Windows.Controls.UserControl
                     If MergeLayersOK() Then
                         CorelPP.ActiveDocument.Layers.Merge()
 
-                        If StertchTypeOn = "MirrorOption" Then
+                        If StretchTypeOn = "MirrorOption" Then
                             StretchMirror(toPixels(currentUnit, bleedValue.Text, CorelPP.ActiveDocument.DpiX))
 
                         Else
@@ -1895,7 +1895,7 @@ Partial Public Class DockerPP : Inherits System.Windows.Controls.UserControl
                     End If
 
                 Else
-                    If StertchTypeOn = "MirrorOption" Then
+                    If StretchTypeOn = "MirrorOption" Then
                         StretchMirror(toPixels(currentUnit, bleedValue.Text, CorelPP.ActiveDocument.DpiX))
                     Else
                         ' Only for the stretched type, a zoom of exactly 200 or 400 is moved by
@@ -2381,14 +2381,14 @@ Partial Public Class DockerPP : Inherits System.Windows.Controls.UserControl
     Private Sub StretchTypeBleed_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles StretchTypeBleed.Click
         StretchTypeBleed.IsEnabled = False
         StretchTypeMirror.IsEnabled = True
-        StertchTypeOn = "BleedOption"
+        StretchTypeOn = "BleedOption"
         bleedValue.Focus()
     End Sub
 
-    Private Sub bleedTypeStretch_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles StretchTypeMirror.Click
+    Private Sub StretchTypeMirror_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles StretchTypeMirror.Click
         StretchTypeBleed.IsEnabled = True
         StretchTypeMirror.IsEnabled = False
-        StertchTypeOn = "MirrorOption"
+        StretchTypeOn = "MirrorOption"
         bleedValue.Focus()
     End Sub
 
