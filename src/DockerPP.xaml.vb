@@ -1285,7 +1285,7 @@ Partial Public Class DockerPP : Inherits System.Windows.Controls.UserControl
     End Sub
 
     Private Sub imageReSizeButton_LostFocus(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles imageReSizeButton.LostFocus
-        imageReSizeButton.Background = CType(originalBackgroundButtonColor, System.Windows.Media.Brush)
+        imageReSizeButton.Background = originalBackgroundButtonColor
     End Sub
 
     Private Sub imageReSizeX_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Input.KeyEventArgs) Handles imageReSizeX.KeyDown
@@ -1506,9 +1506,7 @@ Partial Public Class DockerPP : Inherits System.Windows.Controls.UserControl
     ''' compile time.
     ''' </summary>
     Private Sub SetActiveTool(ByVal toolID As Integer)
-        Dim scriptplugin = CorelPP.CorelScript()
-        scriptplugin.SetActiveTool(toolID)
-        scriptplugin = Nothing
+        CorelPP.CorelScript().SetActiveTool(toolID)
     End Sub
 
     ''' <summary>
@@ -1638,7 +1636,7 @@ Partial Public Class DockerPP : Inherits System.Windows.Controls.UserControl
     End Sub
 
     Private Sub cropImageButton_LostFocus(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles cropImageButton.LostFocus
-        cropImageButton.Background = CType(originalBackgroundButtonColor, System.Windows.Media.Brush)
+        cropImageButton.Background = originalBackgroundButtonColor
     End Sub
 
     Private Sub newImageSizeX_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Input.KeyEventArgs) Handles newImageSizeX.KeyDown
@@ -1884,7 +1882,7 @@ Partial Public Class DockerPP : Inherits System.Windows.Controls.UserControl
                         ' URLAddress marks the layer. updateCurrentImage reads both back. Example:
                         ' 300 at 300 dpi is later shown as 1 in inch units. After a resolution
                         ' change the pixel depth stays the same but the shown value moves.
-                        CorelPP.ActiveLayer.URLComment = CType(toPixels(currentUnit, bleedValue.Text, CorelPP.ActiveDocument.DpiX), String)
+                        CorelPP.ActiveLayer.URLComment = toPixels(currentUnit, bleedValue.Text, CorelPP.ActiveDocument.DpiX)
                         CorelPP.ActiveLayer.URLAddress = "ThisIsTheStretch"
                         updateCurrentImage()
 
@@ -1923,7 +1921,7 @@ Partial Public Class DockerPP : Inherits System.Windows.Controls.UserControl
 
                     CorelPP.ActiveDocument.Background.ConvertToLayer()
                     CorelPP.ActiveLayer.Name = Prep_and_Stretch_Objects(1)
-                    CorelPP.ActiveLayer.URLComment = CType(toPixels(currentUnit, bleedValue.Text, CorelPP.ActiveDocument.DpiX), String)
+                    CorelPP.ActiveLayer.URLComment = toPixels(currentUnit, bleedValue.Text, CorelPP.ActiveDocument.DpiX)
                     CorelPP.ActiveLayer.URLAddress = "ThisIsTheStretch"
                     updateCurrentImage()
 
@@ -2424,6 +2422,6 @@ Partial Public Class DockerPP : Inherits System.Windows.Controls.UserControl
     End Sub
 
     Private Sub applyBleedButton_LostFocus(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles applyBleedButton.LostFocus
-        applyBleedButton.Background = CType(originalBackgroundButtonColor, System.Windows.Media.Brush)
+        applyBleedButton.Background = originalBackgroundButtonColor
     End Sub
 End Class
