@@ -557,7 +557,7 @@ Partial Public Class DockerPP : Inherits System.Windows.Controls.UserControl
             Select Case CorelPP.ActiveDocument.Rulers.HUnits
                 ' Only ruler codes 1, 3, 4 and 5 are handled. Any other unit switches every tool
                 ' off.
-                Case 1, 3, 4, 5
+                Case PhotoPaintCore.cdrUnit.cdrInch, PhotoPaintCore.cdrUnit.cdrMillimeter, PhotoPaintCore.cdrUnit.cdrCentimeter, PhotoPaintCore.cdrUnit.cdrPixel
                     updateCurrentImage()
                     If currentTab = "Resize" Then
                         cropOff()
@@ -669,13 +669,13 @@ Partial Public Class DockerPP : Inherits System.Windows.Controls.UserControl
     ''' result is a Double and gets rounded when stored in an Integer.
     ''' </summary>
     Function toPixels(ByVal units As Integer, ByVal nonPixelMesure As Double, ByVal documentResolution As Integer)
-        If units = 1 Then
+        If units = PhotoPaintCore.cdrUnit.cdrInch Then
             Return nonPixelMesure * documentResolution
-        ElseIf units = 5 Then
+        ElseIf units = PhotoPaintCore.cdrUnit.cdrPixel Then
             Return nonPixelMesure
-        ElseIf units = 3 Then
+        ElseIf units = PhotoPaintCore.cdrUnit.cdrMillimeter Then
             Return nonPixelMesure * documentResolution / 25.4    'We have to convert dpi/inch to dpi/mm
-        ElseIf units = 4 Then
+        ElseIf units = PhotoPaintCore.cdrUnit.cdrCentimeter Then
             Return nonPixelMesure * documentResolution / 2.54 'We have to convert dpi/inch to dpi/cm
         End If
         Return nonPixelMesure * documentResolution
@@ -686,13 +686,13 @@ Partial Public Class DockerPP : Inherits System.Windows.Controls.UserControl
     ''' (cm). Code 5 returns the pixel count unchanged.
     ''' </summary>
     Function fromPixels(ByVal units As Integer, ByVal pixelMesure As Integer, ByVal documentResolution As Integer)
-        If units = 1 Then
+        If units = PhotoPaintCore.cdrUnit.cdrInch Then
             Return pixelMesure / documentResolution
-        ElseIf units = 5 Then
+        ElseIf units = PhotoPaintCore.cdrUnit.cdrPixel Then
             Return pixelMesure
-        ElseIf units = 3 Then
+        ElseIf units = PhotoPaintCore.cdrUnit.cdrMillimeter Then
             Return pixelMesure / documentResolution * 25.4   'We have to convert dpi/inch to dpi/mm
-        ElseIf units = 4 Then
+        ElseIf units = PhotoPaintCore.cdrUnit.cdrCentimeter Then
             Return pixelMesure / documentResolution * 2.54   'We have to convert dpi/inch to dpi/cm
         End If
         Return pixelMesure / documentResolution
@@ -705,7 +705,7 @@ Partial Public Class DockerPP : Inherits System.Windows.Controls.UserControl
     Function setUnitsAndResolution(ByVal units As Integer)
 
         currentUnit = units
-        If units = 1 Then
+        If units = PhotoPaintCore.cdrUnit.cdrInch Then
             currentUnitCode = Prep_and_Stretch_units(0)
             imageResolutionType.Text = "dpi"
             newImageResolutionType.Text = "dpi"
@@ -717,7 +717,7 @@ Partial Public Class DockerPP : Inherits System.Windows.Controls.UserControl
             newImageSizeUnitTypeX.Text = Prep_and_Stretch_units(0)
             bleedUnitType.Text = Prep_and_Stretch_units(0)
             imageStretchValueType.Text = Prep_and_Stretch_units(0)
-        ElseIf units = 5 Then
+        ElseIf units = PhotoPaintCore.cdrUnit.cdrPixel Then
             currentUnitCode = Prep_and_Stretch_units(2)
             imageResolutionType.Text = "dpi"
             newImageResolutionType.Text = "dpi"
@@ -729,7 +729,7 @@ Partial Public Class DockerPP : Inherits System.Windows.Controls.UserControl
             newImageSizeUnitTypeX.Text = Prep_and_Stretch_units(2)
             bleedUnitType.Text = Prep_and_Stretch_units(2)
             imageStretchValueType.Text = Prep_and_Stretch_units(2)
-        ElseIf units = 3 Then
+        ElseIf units = PhotoPaintCore.cdrUnit.cdrMillimeter Then
             currentUnitCode = Prep_and_Stretch_units(3)
             imageResolutionType.Text = "dpi"
             newImageResolutionType.Text = "dpi"
@@ -741,7 +741,7 @@ Partial Public Class DockerPP : Inherits System.Windows.Controls.UserControl
             newImageSizeUnitTypeX.Text = Prep_and_Stretch_units(3)
             bleedUnitType.Text = Prep_and_Stretch_units(3)
             imageStretchValueType.Text = Prep_and_Stretch_units(3)
-        ElseIf units = 4 Then
+        ElseIf units = PhotoPaintCore.cdrUnit.cdrCentimeter Then
             currentUnitCode = Prep_and_Stretch_units(1)
             imageResolutionType.Text = "dpi"
             newImageResolutionType.Text = "dpi"
@@ -1224,16 +1224,16 @@ Partial Public Class DockerPP : Inherits System.Windows.Controls.UserControl
     ''' gives 12 x 8. In pixel units the sizes are not changed.
     ''' </summary>
     Function calculateFromResolution(ByVal CurrentUnit As Integer, ByVal Resolution As Integer) As Integer
-        If CurrentUnit = 1 Then
+        If CurrentUnit = PhotoPaintCore.cdrUnit.cdrInch Then
             imageReSizeX.Text = imageWidth / Resolution
             imageReSizeY.Text = imageHeight / Resolution
-        ElseIf CurrentUnit = 5 Then
+        ElseIf CurrentUnit = PhotoPaintCore.cdrUnit.cdrPixel Then
             imageReSizeX.Text = imageWidth
             imageReSizeY.Text = imageHeight
-        ElseIf CurrentUnit = 3 Then
+        ElseIf CurrentUnit = PhotoPaintCore.cdrUnit.cdrMillimeter Then
             imageReSizeX.Text = imageWidth / Resolution * 25.4
             imageReSizeY.Text = imageHeight / Resolution * 25.4
-        ElseIf CurrentUnit = 4 Then
+        ElseIf CurrentUnit = PhotoPaintCore.cdrUnit.cdrCentimeter Then
             imageReSizeX.Text = imageWidth / Resolution * 2.54
             imageReSizeY.Text = imageHeight / Resolution * 2.54
         Else
@@ -1250,11 +1250,11 @@ Partial Public Class DockerPP : Inherits System.Windows.Controls.UserControl
     End Function
 
     Function calculateNewResolution(ByVal units As Integer, ByVal pixelMesure As Integer, ByVal imageReSize As Double)
-        If units = 1 Then
+        If units = PhotoPaintCore.cdrUnit.cdrInch Then
             Return CInt(Math.Round(pixelMesure / imageReSize, 0))
-        ElseIf units = 3 Then
+        ElseIf units = PhotoPaintCore.cdrUnit.cdrMillimeter Then
             Return CInt(Math.Round(pixelMesure / imageReSize * 25.4, 0))
-        ElseIf units = 4 Then
+        ElseIf units = PhotoPaintCore.cdrUnit.cdrCentimeter Then
             Return CInt(Math.Round(pixelMesure / imageReSize * 2.54, 0))
         End If
         Return CInt(Math.Round(pixelMesure / imageReSize * 1, 0))
